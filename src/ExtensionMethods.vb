@@ -439,6 +439,13 @@ Public Module ExtensionMethods
 
 #Region "String"
 
+  ''' <summary>Adds "\" to a non-empty text that does not end in one; "" stays "".</summary>
+  <Runtime.CompilerServices.Extension>
+  Public Function AppendBackSlashIfMissing(Value As String) As String
+    If Value.Length = 0 OrElse Value.EndsWith("\") Then Return Value
+    Return $"{Value}\"
+  End Function
+
   ''' <summary>
   '''   Check if string is number ( 23.983 )
   ''' </summary>
