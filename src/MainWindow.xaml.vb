@@ -1000,13 +1000,13 @@ Partial Public Class MainWindow
       Dim ChatAssetsFolder As String = $"{Globals.ApplicationRoot}chat\wwwroot\assets\"
       Dim WebClientAssetsFolder As String = $"{Globals.ApplicationRoot}WebClient\wwwroot\assets\"
       If Directory.Exists(ChatAssetsFolder) Then
-        Dim ChatAssetFiles As List(Of String) = GetDirectoryToList(ChatAssetsFolder, False)
+        Dim ChatAssetFiles As List(Of String) = GetDirectoryToList($"{ChatAssetsFolder}*.*", False)
         For Each sFile As String In ChatAssetFiles
           If KillFile(sFile) Then AddLog($"Deleted {sFile}")
         Next
       End If
       If Directory.Exists(WebClientAssetsFolder) Then
-        Dim WebClientAssetFiles As List(Of String) = GetDirectoryToList(WebClientAssetsFolder, False)
+        Dim WebClientAssetFiles As List(Of String) = GetDirectoryToList($"{WebClientAssetsFolder}*.*", False)
         For Each sFile As String In WebClientAssetFiles
           If KillFile(sFile) Then AddLog($"Deleted {sFile}")
         Next
