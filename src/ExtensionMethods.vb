@@ -75,15 +75,18 @@ Public Module ExtensionMethods
 
   Public Function CopyFiles(ByVal SourceDirectory As String, ByVal DestinationDirectory As String) As Boolean
     Try
+      Dim Result As Boolean = True
       CheckDirectoryExistsOrCreate(DestinationDirectory)
       For Each newPath As String In System.IO.Directory.GetFiles(SourceDirectory, "*.*", System.IO.SearchOption.AllDirectories)
         Try
-          File.Copy(newPath, newPath.Replace(SourceDirectory, DestinationDirectory))
+          CheckDirectoryExistsOrCreate(IO.Path.GetDirectoryName(newPath.Replace(SourceDirectory, DestinationDirectory)))
+          File.Copy(newPath, newPath.Replace(SourceDirectory, DestinationDirectory), True)
         Catch
+          Result = False
           Threading.Thread.Sleep(2000)
         End Try
       Next
-      Return True
+      Return Result
     Catch
       Return False
     End Try
@@ -100,7 +103,7 @@ Public Module ExtensionMethods
         ' Delete All Files
         Dim oFile As String
         For Each oFile In Directory.GetFiles(SrcFilesFolder)
-          If CheckFileExists(oFile) Then File.Delete(oFile)
+          If File.Exists(oFile) Then File.Delete(oFile)
         Next
       End If
     Catch
@@ -113,7 +116,7 @@ Public Module ExtensionMethods
 
   Public Sub DeleteFile(ByVal FullFileName As String)
     Try
-      If CheckFileExists(FullFileName) Then File.Delete(FullFileName)
+      If File.Exists(FullFileName) Then File.Delete(FullFileName)
     Catch
 
     End Try
@@ -121,10 +124,10 @@ Public Module ExtensionMethods
 
   Public Function KillFile(ByVal FullFileName As String) As Boolean
     Try
-      If CheckFileExists(FullFileName) Then
+      If IO.File.Exists(FullFileName) Then
         IO.File.Delete(FullFileName)
       End If
-      Return Not CheckFileExists(FullFileName)
+      Return Not IO.File.Exists(FullFileName)
     Catch ex As Exception
       Return False
     End Try
@@ -230,8 +233,9 @@ Public Module ExtensionMethods
     If Url.IndexOf("?") > 0 Then value = Mid(Url, Url.IndexOf("?") + 2)
     If value.Length > 0 Then
       args = HttpUtility.ParseQueryString(value)
+      value = ""
       For Each key As String In args.Keys
-        value += key & "=" & args(key) & "&"
+        value += HttpUtility.UrlEncode(key) & "=" & HttpUtility.UrlEncode(args(key)) & "&"
       Next
       Return Url.Substring(0, Url.IndexOf("?")) & "?" & value
     End If
@@ -263,7 +267,7 @@ Public Module ExtensionMethods
       Process.Start()
 
     End With
-    Process = Nothing
+    Process.Dispose()
   End Sub
 
   Public Sub CreateCMDFromList(ByVal CMDFileName As String,
@@ -317,7 +321,7 @@ Public Module ExtensionMethods
     ' ----------------------------------------------------------------------------
     ' Add Critical Part 2 of 3 - Verify Value Exists In Registry Entries Array
     ' ----------------------------------------------------------------------------
-    If oRegistry.Exists(Function(part) part.ToUpperInvariant.StartsWith(ValueName.ToUpperInvariant)) Then Return True
+    If oRegistry.Exists(Function(part) part.ToUpperInvariant.StartsWith(ValueName.ToUpperInvariant & "=")) Then Return True
 
     ' ----------------------------------------------------------------------------
     ' Add Critical Part 3 of 3 - Return No Value
@@ -406,11 +410,11 @@ Public Module ExtensionMethods
 
     Dim blnExe As Boolean = True
     Dim oFileList As List(Of String) = GetDirectoryToList(ExeDirectory & "*.exe", False)
-    If oFileList Is Nothing Then
+    If oFileList.Count = 0 Then
       oFileList = GetDirectoryToList(ExeDirectory & "*.bat", False)
       blnExe = False
     End If
-    If oFileList Is Nothing Then Exit Sub
+    If oFileList.Count = 0 Then Exit Sub
 
     If blnExe Then
       Process.Start(ExeDirectory & ExeName)
@@ -453,7 +457,7 @@ Public Module ExtensionMethods
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Function RegExIsNumberDecimal(ByVal sString As String) As Boolean
-    Return (System.Text.RegularExpressions.Regex.IsMatch(sString, "^[0-9]*(?:\.[0-9]*)?$"))
+    Return (System.Text.RegularExpressions.Regex.IsMatch(sString, "^(?=\.?[0-9])[0-9]*(?:\.[0-9]*)?$"))
   End Function
 
   Public Function IsJson(ByVal TestString As String) As Boolean

@@ -18,4 +18,10 @@ Public Class SupportCheckTests
     Assert.True(IsJson("{""expires"":""2027-01-31""}"))
     Assert.False(IsJson("Expires 2027-01-31"))
   End Sub
+
+  <Fact>
+  Public Sub QueryValuesAreEncodedOnce()
+    Assert.Equal("https://x.example/list?name=a+b%26c&mail=me%40x.example&", URLEncode("https://x.example/list?name=a b%26c&mail=me@x.example"))
+    Assert.Equal("me@x.example", URLEncode("me@x.example"))
+  End Sub
 End Class
