@@ -483,6 +483,7 @@ Partial Public Class MainWindow
   End Sub
 
   Private Sub DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
+    If e.Error IsNot Nothing Or e.Cancelled Then KillFile(UpdateWithBlob.LocalPath)
     AfterDownload()
   End Sub
 
@@ -659,10 +660,11 @@ Partial Public Class MainWindow
           oFile.Contains(".v23.2") Or
           oFile.Contains(".v24.2") Or
           oFile.Contains(".v25.1") Then
-          oFile.Replace(".v24.2", NewVersionMask)
-          oFile.Replace(".v24.1.", NewVersionMask)
-          oFile.Replace(".v23.2.", NewVersionMask)
-          Dim newFile As String = oFile.Replace(".v23.1.", NewVersionMask)
+          Dim newFile As String = oFile.Replace(".v24.2.", NewVersionMask)
+          newFile = newFile.Replace(".v24.1.", NewVersionMask)
+          newFile = newFile.Replace(".v23.2.", NewVersionMask)
+          newFile = newFile.Replace(".v25.1.", NewVersionMask)
+          newFile = newFile.Replace(".v23.1.", NewVersionMask)
           If File.Exists(newFile) Then
             File.Delete(oFile)
           End If
@@ -890,7 +892,6 @@ Partial Public Class MainWindow
         AddLog("Restarting main service")
         If Globals.ApplicationServiceStart() Then
           AddLog("Restarted main service")
-          Return True
         Else
           AddLog("Failed to start main service")
           Return False

@@ -348,17 +348,18 @@ Public Class clsGlobals
     Public Function ApplicationServiceStart() As Boolean
         Try
             If ApplicationServerServiceName.Length > 0 Then
-                Dim oServiceController = New ServiceController(ApplicationServerServiceName)
-                If oServiceController.Status = ServiceControllerStatus.Stopped Then
-                    Dim oTimeOut = TimeSpan.FromSeconds(5)
-                    oServiceController.Start()
-                    oServiceController.WaitForStatus(ServiceControllerStatus.Running, oTimeOut)
-                    Return True
-                Else
-                    If (oServiceController.Status = ServiceControllerStatus.Running) = False Or (oServiceController.Status = ServiceControllerStatus.StartPending) = False Then
-                        Return False
+                Using oServiceController = New ServiceController(ApplicationServerServiceName)
+                    If oServiceController.Status = ServiceControllerStatus.Stopped Then
+                        Dim oTimeOut = TimeSpan.FromSeconds(5)
+                        oServiceController.Start()
+                        oServiceController.WaitForStatus(ServiceControllerStatus.Running, oTimeOut)
+                        Return True
+                    Else
+                        If (oServiceController.Status = ServiceControllerStatus.Running) = False And (oServiceController.Status = ServiceControllerStatus.StartPending) = False Then
+                            Return False
+                        End If
                     End If
-                End If
+                End Using
                 Return True
             Else
                 Return False
@@ -541,7 +542,7 @@ Public Class clsGlobals
 
             End If
 
-            MessageBox.Show("A System Error Has Occurred", $"{strDesc} From {ProcName}", MessageBoxButton.YesNo, MessageBoxImage.Error)
+            MessageBox.Show($"{strDesc} From {ProcName}", "A System Error Has Occurred", MessageBoxButton.OK, MessageBoxImage.Error)
         Catch
             ' If showing the error fails, the failure is kept here instead of being raised, so
             ' this method never throws.

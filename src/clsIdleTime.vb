@@ -14,9 +14,10 @@ Public Class clsIdleTime
                 LASTINPUTINFO.cbSize = Marshal.SizeOf(LASTINPUTINFO)
 
                 If GetLastInputInfo(LASTINPUTINFO) Then
-                    ' Both values are milliseconds since boot. The Double result is rounded to
+                    ' Both values are milliseconds since boot, and wrap together, so the difference
+                    ' is taken modulo 2^32. The Double result is rounded to
                     ' Integer with banker's rounding, e.g. 90,500 ms gives 90.5 and then 90.
-                    Return (Environment.TickCount - LASTINPUTINFO.dwTime) / 1000.0
+                    Return ((CLng(Environment.TickCount) - LASTINPUTINFO.dwTime) And &HFFFFFFFFL) / 1000.0
                 Else
                     Return 0
                 End If
@@ -34,7 +35,7 @@ Public Class clsIdleTime
 
                 If GetLastInputInfo(LASTINPUTINFO) Then
                     ' For example, 90,000 ms gives 1.5 minutes, which rounds to 2.
-                    Return (Environment.TickCount - LASTINPUTINFO.dwTime) / 1000.0 / 60.0
+                    Return ((CLng(Environment.TickCount) - LASTINPUTINFO.dwTime) And &HFFFFFFFFL) / 1000.0 / 60.0
                 Else
                     Return 0
                 End If
