@@ -79,8 +79,9 @@ Public Module ExtensionMethods
       CheckDirectoryExistsOrCreate(DestinationDirectory)
       For Each newPath As String In System.IO.Directory.GetFiles(SourceDirectory, "*.*", System.IO.SearchOption.AllDirectories)
         Try
-          CheckDirectoryExistsOrCreate(IO.Path.GetDirectoryName(newPath.Replace(SourceDirectory, DestinationDirectory)))
-          File.Copy(newPath, newPath.Replace(SourceDirectory, DestinationDirectory), True)
+          Dim TargetPath As String = newPath.Replace(SourceDirectory, DestinationDirectory)
+          CheckDirectoryExistsOrCreate(IO.Path.GetDirectoryName(TargetPath))
+          File.Copy(newPath, TargetPath, True)
         Catch
           Result = False
           Threading.Thread.Sleep(2000)
