@@ -315,17 +315,17 @@ Public Module ExtensionMethods
 
   Public Function ValueExists(ByVal RegKeyParts As String(), ByVal ValueName As String) As Boolean
     ' ----------------------------------------------------------------------------
-    ' Add Critical Part 1 of 3 - GetRegistryAll() Command To Get Registry Into Array Variable
+    ' GetRegistryAll() Command To Get Registry Into Array Variable
     ' ----------------------------------------------------------------------------
     oRegistry = GetRegistryAll(RegKeyParts)
 
     ' ----------------------------------------------------------------------------
-    ' Add Critical Part 2 of 3 - Verify Value Exists In Registry Entries Array
+    ' Verify Value Exists In Registry Entries Array
     ' ----------------------------------------------------------------------------
     If oRegistry.Exists(Function(part) part.ToUpperInvariant.StartsWith(ValueName.ToUpperInvariant & "=")) Then Return True
 
     ' ----------------------------------------------------------------------------
-    ' Add Critical Part 3 of 3 - Return No Value
+    ' Return No Value
     ' ----------------------------------------------------------------------------
     Return False
   End Function
