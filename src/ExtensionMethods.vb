@@ -140,9 +140,8 @@ Public Module ExtensionMethods
   Public Sub CreateDirectory(ByVal DirectoryName As String)
     Try
       If DirectoryName.Length > 0 Then
-        Dim Directory As IO.DirectoryInfo = Nothing
         If Not DirectoryExists(DirectoryName) Then
-          Directory = System.IO.Directory.CreateDirectory(DirectoryName)
+          System.IO.Directory.CreateDirectory(DirectoryName)
         End If
       End If
     Catch
@@ -176,9 +175,9 @@ Public Module ExtensionMethods
 
       Dim di As New IO.DirectoryInfo(Left(Directory, Directory.LastIndexOf("\")))
 
-      FilesList = (From x In New IO.DirectoryInfo(di.FullName).GetFiles(Directory.Substring(Directory.LastIndexOf("\") + 1), If(RecurseDirectories,
-                                                                                                                              IO.SearchOption.AllDirectories,
-                                                                                                                              IO.SearchOption.TopDirectoryOnly))
+      FilesList = (From x In di.GetFiles(Directory.Substring(Directory.LastIndexOf("\") + 1), If(RecurseDirectories,
+                                                                                               IO.SearchOption.AllDirectories,
+                                                                                               IO.SearchOption.TopDirectoryOnly))
                    ).Select(Function(x) x.FullName).ToList()
     Catch
 
@@ -200,7 +199,7 @@ Public Module ExtensionMethods
       Else
         di = New IO.DirectoryInfo(Directory)
       End If
-      FilesList = (From x In New IO.DirectoryInfo(di.FullName).GetFiles(Directory.Substring(Directory.LastIndexOf("\") + 1), If(RecurseDirectories, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+      FilesList = (From x In di.GetFiles(Directory.Substring(Directory.LastIndexOf("\") + 1), If(RecurseDirectories, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
                    Where (x.LastWriteTime >= [From])
                    ).Select(Function(x) x.FullName).ToList()
     Catch
@@ -366,7 +365,7 @@ Public Module ExtensionMethods
       If localKey Is Nothing Then Return [Default]
     Next
 
-    Dim Result As Integer = CInt(localKey.GetValue(ValueName, CInt([Default])))
+    Dim Result As Integer = CInt(localKey.GetValue(ValueName, [Default]))
     Try
       localKey.Close()
     Catch
@@ -487,7 +486,7 @@ Public Module ExtensionMethods
     ' Faster Than Format(Date)
     Static Year, Month, Day As String
     Year = dDateTime.Year.ToString
-    Month = MonthFromNumber(CInt(dDateTime.Month.ToString))
+    Month = MonthFromNumber(dDateTime.Month)
     Day = dDateTime.Day.ToString
 
     Return Day & " " & Month & " " & Year

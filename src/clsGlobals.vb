@@ -535,8 +535,6 @@ Public Class clsGlobals
             ' Only CR+LF pairs are replaced. A lone LF stays in the text.
             strDesc = Replace(strDesc, vbCrLf, " ")
 
-            Dim strMessage As String = $"{My.Application.Info.AssemblyName} {strDesc} FROM {ProcName}"
-
             If strDesc.Length > 170 Then
                 strDesc = Mid(strDesc, 1, 170) & "..."
 
