@@ -59,15 +59,15 @@ Partial Public Class MainWindow
 
     Call LoadAppName()
     Me.PreRelease = BoolFromString(Globals.Registry("AvailableBuildCheckPreRelease", "false"))
-    Dim str As String = Environment.CommandLine
-    If Not String.IsNullOrEmpty(str) Then
-      If str.ToUpperInvariant.Contains("REINSTALL") Then
+    Dim CommandLine As String = Environment.CommandLine
+    If Not String.IsNullOrEmpty(CommandLine) Then
+      If CommandLine.ToUpperInvariant.Contains("REINSTALL") Then
         Me.ReInstallLastUpdate = True
       End If
-      If str.ToUpperInvariant.Contains("CLIENT") Then
+      If CommandLine.ToUpperInvariant.Contains("CLIENT") Then
         Me.ClientOnly = True
       End If
-      If str.ToUpperInvariant.Contains("AUTO") Then
+      If CommandLine.ToUpperInvariant.Contains("AUTO") Then
         Me.AutoUpdate = True
       End If
     End If
@@ -625,8 +625,8 @@ Partial Public Class MainWindow
 
   Private Function CopyUpdateExe() As Boolean
     Try
-      Dim UpdatesPath = $"{Globals.ApplicationRoot}Updates\"
-      If Not Directory.Exists(UpdatesPath) Then Directory.CreateDirectory(UpdatesPath)
+      Dim RootUpdatesPath = $"{Globals.ApplicationRoot}Updates\"
+      If Not Directory.Exists(RootUpdatesPath) Then Directory.CreateDirectory(RootUpdatesPath)
       If CopyUpdateFile("WhosOnUpdate.exe") And CopyUpdateFile("ChilkatDotNet48.dll") Then Return True
       Return False
     Catch
@@ -678,7 +678,7 @@ Partial Public Class MainWindow
 
     Try
       Dim zip As New Chilkat.Zip
-      Dim fExtension As Integer
+      Dim DotIndex As Integer
       Dim FileExtension As String = ""
       Dim FileList As New List(Of String)
       UnzipPath = Globals.ApplicationRoot
@@ -694,8 +694,8 @@ Partial Public Class MainWindow
           e = zip.GetEntryByIndex(i)
           If (e.EntryType = 0) Then
             If (e.IsDirectory = False) Then
-              fExtension = e.FileName.LastIndexOf(".")
-              If fExtension > 0 Then FileExtension = e.FileName.Substring(fExtension + 1).ToLowerInvariant
+              DotIndex = e.FileName.LastIndexOf(".")
+              If DotIndex > 0 Then FileExtension = e.FileName.Substring(DotIndex + 1).ToLowerInvariant
               If FileExtension = "dll" Or FileExtension = "exe" Then
                 If IsFileInUse($"{UnzipPath}{e.FileName.Replace("/", "\")}") Then FileList.Add($"{UnzipPath}{e.FileName.Replace("/", "\")}")
               End If
@@ -801,8 +801,8 @@ Partial Public Class MainWindow
   Private Sub StartClient()
     Try
       If chkStartStudio.IsChecked Then
-        Dim ClientState As String = $"{Globals.ApplicationRoot}WhosOnClient.exe"
-        If File.Exists(ClientState) Then System.Diagnostics.Process.Start(ClientState)
+        Dim ClientExePath As String = $"{Globals.ApplicationRoot}WhosOnClient.exe"
+        If File.Exists(ClientExePath) Then System.Diagnostics.Process.Start(ClientExePath)
       End If
     Catch
     End Try

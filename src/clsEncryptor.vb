@@ -28,10 +28,10 @@ Public Class clsEncryptor
 
     Public Function DecryptString(encryptedtext As String) As String
         Try
-        Dim btyeCipherText As Byte() = Convert.FromBase64String(encryptedtext)
+        Dim CipherBytes As Byte() = Convert.FromBase64String(encryptedtext)
         Dim ms As New MemoryStream
         Using decStream As New CryptoStream(ms, TripleDes.CreateDecryptor, CryptoStreamMode.Write)
-            decStream.Write(btyeCipherText, 0, btyeCipherText.Length)
+            decStream.Write(CipherBytes, 0, CipherBytes.Length)
             decStream.FlushFinalBlock()
             Return UnicodeEncoding.Unicode.GetString(ms.ToArray)
         End Using

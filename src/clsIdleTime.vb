@@ -8,16 +8,16 @@ Public Class clsIdleTime
     Public ReadOnly Property IdleSeconds As Integer
         Get
             Try
-                Dim LASTINPUTINFO As New LASTINPUTINFO
+                Dim LastInput As New LASTINPUTINFO
                 ' cbSize must be set before the call, or GetLastInputInfo fails and this returns
                 ' 0.
-                LASTINPUTINFO.cbSize = Marshal.SizeOf(LASTINPUTINFO)
+                LastInput.cbSize = Marshal.SizeOf(LastInput)
 
-                If GetLastInputInfo(LASTINPUTINFO) Then
+                If GetLastInputInfo(LastInput) Then
                     ' Both values are milliseconds since boot, and wrap together, so the difference
                     ' is taken modulo 2^32. The Double result is rounded to
                     ' Integer with banker's rounding, e.g. 90,500 ms gives 90.5 and then 90.
-                    Return ((CLng(Environment.TickCount) - LASTINPUTINFO.dwTime) And &HFFFFFFFFL) / 1000.0
+                    Return ((CLng(Environment.TickCount) - LastInput.dwTime) And &HFFFFFFFFL) / 1000.0
                 Else
                     Return 0
                 End If
@@ -30,12 +30,12 @@ Public Class clsIdleTime
     Public ReadOnly Property IdleMinutes As Integer
         Get
             Try
-                Dim LASTINPUTINFO As New LASTINPUTINFO
-                LASTINPUTINFO.cbSize = Marshal.SizeOf(LASTINPUTINFO)
+                Dim LastInput As New LASTINPUTINFO
+                LastInput.cbSize = Marshal.SizeOf(LastInput)
 
-                If GetLastInputInfo(LASTINPUTINFO) Then
+                If GetLastInputInfo(LastInput) Then
                     ' For example, 90,000 ms gives 1.5 minutes, which rounds to 2.
-                    Return ((CLng(Environment.TickCount) - LASTINPUTINFO.dwTime) And &HFFFFFFFFL) / 1000.0 / 60.0
+                    Return ((CLng(Environment.TickCount) - LastInput.dwTime) And &HFFFFFFFFL) / 1000.0 / 60.0
                 Else
                     Return 0
                 End If
